@@ -389,7 +389,22 @@ Public Class NoteWindowViewModel
         End Get
     End Property
 
+    ''' <summary>
+    ''' Asks first, then deletes the note, closes its window and refreshes the main window's notes
+    ''' list and the jump list.
+    ''' </summary>
     Sub DeleteNoteExecute()
+        Dim c As New ConfirmWindow("Delete note", "Are you sure you want to delete the note " + Chr(34) + Me.mNoteWindow.Title + Chr(34) + "?", Application.Current.FindResource("Language_Button_Yes").ToString.ToLower(), Application.Current.FindResource("Language_Button_No").ToString.ToLower())
+        c.Owner = Me.mNoteWindow
+        c.ShowDialog()
+        If c.DialogResult.HasValue And c.DialogResult.Value Then
+            Dim nh As New NoteHelper
+            nh.DeleteNote(Me.mNoteWindow.NoteId)
+            Me.mNoteWindow.CloseWithoutSaving()
+            Dim mainViewModel = CType(Application.Current.MainWindow.DataContext, MainWindowViewModel)
+            mainViewModel.RefreshNotes()
+            mainViewModel.RefreshJumpList()
+        End If
     End Sub
     Function CanDeleteNoteExecute() As Boolean
         Return True
@@ -399,6 +414,40 @@ Public Class NoteWindowViewModel
             Return New RelayCommand(AddressOf DeleteNoteExecute, AddressOf CanDeleteNoteExecute)
         End Get
     End Property
+    ''' <summary>
+    ''' Mails the note, as RTF, to the recipients given in the share panel (separated by ; or ,).
+    ''' The mail is sent in the background; a notification tells how it went.
+    ''' </summary>
+    Sub SendMailExecute(ByVal param As Object)
+        Me.mRecipients = CStr(param).Split(New Char() {";"c, ","c}).Select(Function(r) r.Trim()).Where(Function(r) r <> "").ToArray()
+        If Me.mRecipients.Length = 0 Then
+            Me.mNoteWindow.MetroNotification.Show(Constants.constMissingRecipientTitle, Constants.constMissingRecipientBody, Constants.constShowNotificationSeconds)
+            Exit Sub
+        End If
+        Me.mNoteWindow.MetroNotification.Show(Constants.constMailSendingTitle, Constants.constMailSendingBody)
+        Me.mNoteWindow.SaveNote()
+        Dim title As String = Me.mNoteWindow.Title
+        Dim attachmentPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Tools.SanitizeFilename(title) & ".rtf")
+        Call New NoteHelper().ExportToRtf(Me.mNoteWindow.NoteId, title, attachmentPath)
+        Dim recipients As String() = Me.mRecipients
+        Task.Run(Sub() MailHelper.SendNote(title, recipients, attachmentPath)).ContinueWith(
+            Sub(t)
+                If t.IsFaulted Then
+                    Me.mNoteWindow.MetroNotification.Show(Constants.constMailNotSentTitle, Constants.constMailNotSentBody, Constants.constShowNotificationSeconds)
+                Else
+                    Me.mNoteWindow.MetroNotification.Show(Constants.constMailSentTitle, Constants.constMailSentBody, Constants.constShowNotificationSeconds)
+                End If
+            End Sub, TaskScheduler.FromCurrentSynchronizationContext())
+    End Sub
+    Function CanSendMailExecute(ByVal param As Object) As Boolean
+        Return True
+    End Function
+    ReadOnly Property SendMail() As RelayCommand(Of Object)
+        Get
+            Return New RelayCommand(Of Object)(AddressOf SendMailExecute, AddressOf CanSendMailExecute)
+        End Get
+    End Property
+
     ''' <summary>
     ''' ClearAllProperties drops local formatting, so the note font and size are applied again.
     ''' Otherwise the selection would show whatever the document inherits.
