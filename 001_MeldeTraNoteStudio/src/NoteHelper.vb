@@ -439,14 +439,14 @@ Public Class NoteHelper
                 Case Else
             End Select
 
-            ' These two branches match the search text case-insensitively against both title and
-            ' body text.
+            ' Each branch matches the search text case-insensitively against both title and body
+            ' text.
             If iNotebook.Id.Equals("0") Then 'iNotebook is All Notes
                 noteQueryable = noteQueryable.Where(Function(n) n.Title.ToLower.Contains(iSearchString.ToLower) Or n.Text.ToLower.Contains(iSearchString.ToLower()))
             ElseIf iNotebook.Id.Equals("1") Then 'iNotebook is Unfiled
                 noteQueryable = noteQueryable.Where(Function(n) n.NotebookId.Equals("") And (n.Title.ToLower.Contains(iSearchString.ToLower) Or n.Text.ToLower.Contains(iSearchString.ToLower())))
             Else
-                noteQueryable = noteQueryable.Where(Function(n) n.NotebookId.Equals(iNotebook.Id))
+                noteQueryable = noteQueryable.Where(Function(n) n.NotebookId.Equals(iNotebook.Id) And (n.Title.ToLower.Contains(iSearchString.ToLower) Or n.Text.ToLower.Contains(iSearchString.ToLower())))
             End If
 
             If Not iOrderByLastChanged Then

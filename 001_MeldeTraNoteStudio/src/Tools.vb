@@ -11,7 +11,6 @@ Public Module Tools
 
     Private Const mLanguagesSubDir As String = "Languages"
     Private Const mDefaultLanguageFileName As String = "English.xaml"
-    Private mLanguageDictionary As ResourceDictionary
 
     ''' <summary>
     ''' The user's documents folder.
@@ -79,9 +78,11 @@ Public Module Tools
         Using fs As New FileStream(languageFilePath, FileMode.Open, FileAccess.Read)
             dictionary = CType(XamlReader.Load(fs), ResourceDictionary)
         End Using
-        Application.Current.Resources.MergedDictionaries.Remove(mLanguageDictionary)
+        ' The previous language's dictionary is the one that holds the language keys.
+        For Each previous In Application.Current.Resources.MergedDictionaries.Where(Function(d) d.Contains("Language_Button_Ok")).ToList()
+            Application.Current.Resources.MergedDictionaries.Remove(previous)
+        Next
         Application.Current.Resources.MergedDictionaries.Add(dictionary)
-        mLanguageDictionary = dictionary
     End Sub
 
     Public Function GetAssemblyVersion() As String
