@@ -106,6 +106,80 @@ Partial Public Class MainWindow : Inherits MahApps.Metro.Controls.MetroWindow
     Private Sub ListBoxItem_MouseLeftButtonUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
     End Sub
 
+    Private mDragStart As Point
+    Private mDragNote As NoteViewModel
+    Private mDragAdorner As DragAdorner
+
+    ''' <summary>
+    ''' Remembers the note under the pointer, which a move of the pressed mouse then drags.
+    ''' </summary>
+    Private Sub ListboxNotes_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs)
+        mDragStart = e.GetPosition(RootGrid)
+        Dim lListBoxItem = Tools.FindAncestor(Of ListBoxItem)(CType(e.OriginalSource, DependencyObject))
+        mDragNote = If(lListBoxItem Is Nothing, Nothing, TryCast(lListBoxItem.DataContext, NoteViewModel))
+    End Sub
+
+    ''' <summary>
+    ''' Drags the note's Id, with the note drawn under the pointer, onto a notebook.
+    ''' </summary>
+    Private Sub ListboxNotes_PreviewMouseMove(sender As Object, e As MouseEventArgs)
+        If mDragNote Is Nothing OrElse e.LeftButton <> MouseButtonState.Pressed Then Exit Sub
+        Dim lMove As Vector = e.GetPosition(RootGrid) - mDragStart
+        If Math.Abs(lMove.X) < SystemParameters.MinimumHorizontalDragDistance AndAlso Math.Abs(lMove.Y) < SystemParameters.MinimumVerticalDragDistance Then Exit Sub
+        Dim lNote As NoteViewModel = mDragNote
+        mDragNote = Nothing
+        mDragAdorner = New DragAdorner(lNote, CType(FindResource("NoteDragTemplate"), DataTemplate), RootGrid, Documents.AdornerLayer.GetAdornerLayer(RootGrid))
+        mDragAdorner.UpdatePosition(mDragStart.X, mDragStart.Y)
+        DragDrop.DoDragDrop(ListboxNotes, lNote.Id, DragDropEffects.Move)
+        mDragAdorner.Destroy()
+        mDragAdorner = Nothing
+        ClearDragOver()
+    End Sub
+
+    Private Sub RootGrid_PreviewDragOver(sender As Object, e As DragEventArgs)
+        e.Effects = DragDropEffects.None
+        If mDragAdorner IsNot Nothing Then
+            Dim lPosition As Point = e.GetPosition(RootGrid)
+            mDragAdorner.UpdatePosition(lPosition.X + 10, lPosition.Y + 10)
+        End If
+    End Sub
+
+    Private Function NotebookUnderPointer(e As DragEventArgs) As NotebookViewModel
+        Dim lListBoxItem = Tools.FindAncestor(Of ListBoxItem)(CType(e.OriginalSource, DependencyObject))
+        Return If(lListBoxItem Is Nothing, Nothing, TryCast(lListBoxItem.DataContext, NotebookViewModel))
+    End Function
+
+    Private Sub ClearDragOver()
+        For Each lNotebook In CType(DataContext, MainWindowViewModel).Notebooks
+            lNotebook.IsDragOver = False
+        Next
+    End Sub
+
+    Private Sub ListBoxNotebooks_DragOver(sender As Object, e As DragEventArgs)
+        Dim lNotebook = NotebookUnderPointer(e)
+        ClearDragOver()
+        If lNotebook IsNot Nothing AndAlso e.Data.GetDataPresent(GetType(String)) Then
+            lNotebook.IsDragOver = True
+            e.Effects = DragDropEffects.Move
+        End If
+        e.Handled = True
+    End Sub
+
+    Private Sub ListBoxNotebooks_DragLeave(sender As Object, e As DragEventArgs)
+        ClearDragOver()
+    End Sub
+
+    ''' <summary>
+    ''' Files the dropped note in the notebook under the pointer; the fixed notebooks unfile it.
+    ''' </summary>
+    Private Sub ListBoxNotebooks_Drop(sender As Object, e As DragEventArgs)
+        Dim lNotebook = NotebookUnderPointer(e)
+        ClearDragOver()
+        If lNotebook Is Nothing OrElse Not e.Data.GetDataPresent(GetType(String)) Then Exit Sub
+        Call New NoteHelper().UpdateNotebookByDragDrop(CStr(e.Data.GetData(GetType(String))), lNotebook.Id)
+        CType(DataContext, MainWindowViewModel).RefreshNotes()
+    End Sub
+
 
 #End Region
 
@@ -186,6 +260,7 @@ Partial Public Class MainWindow : Inherits MahApps.Metro.Controls.MetroWindow
     ''' </summary>
     Private Sub MetroWindow_Loaded_1(ByVal sender As Object, ByVal e As RoutedEventArgs)
         mJumplistHelper.RefreshJumpList()
+        mJumplistHelper.ApplyJumpList()
         CType(DataContext, MainWindowViewModel).OptionsChanged = False
         CType(DataContext, MainWindowViewModel).RefreshLists = False
     End Sub

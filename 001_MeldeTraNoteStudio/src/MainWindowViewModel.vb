@@ -1300,9 +1300,9 @@ Public Class MainWindowViewModel
     Public Sub DeleteNoteFromListExecute(ByVal obj As Object)
         If Not obj Is Nothing Then
             Dim nh As New NoteHelper
-            ' The parameter is a note Id. The note is read back to get its title for the prompt
-            ' and for finding open windows.
-            Dim n As Note = nh.GetNote(TryCast(obj, String))
+            ' The parameter is a note Id. The note is read back by Id to get its title for the
+            ' prompt and for finding open windows.
+            Dim n As Note = nh.GetNoteById(TryCast(obj, String))
 
 
             Dim c As New ConfirmWindow("Delete note", "Are you sure you want to delete the note " + Chr(34) + n.Title + Chr(34) + "?", Application.Current.FindResource("Language_Button_Yes").ToString.ToLower(), Application.Current.FindResource("Language_Button_No").ToString.ToLower())
@@ -1357,7 +1357,8 @@ Public Class MainWindowViewModel
 
         If Not obj Is Nothing Then
             Dim nh As New NoteHelper
-            Dim n As Note = nh.GetNote(TryCast(obj, String))
+            ' The parameter is a note Id.
+            Dim n As Note = nh.GetNoteById(TryCast(obj, String))
             If n.Flagged Then
                 n.Flagged = False
                 nh.UpdateNoteFlag(n.Id, False)

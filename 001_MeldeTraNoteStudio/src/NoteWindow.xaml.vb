@@ -94,7 +94,6 @@ Public Class NoteWindow
     End Function
 
     Private Sub ScheduleSave()
-        If mLoading Then Exit Sub
         mSaveTimer.Stop()
         mSaveTimer.Start()
     End Sub
@@ -131,8 +130,10 @@ Public Class NoteWindow
         End Try
         mContentChanged = False
         mBoundsChanged = False
-        RequiresAttention = False
-        MetroNotification.Hide()
+        If RequiresAttention Then
+            RequiresAttention = False
+            MetroNotification.Hide()
+        End If
         mNote.Title = newTitle
         mNote.NotebookId = SelectedNotebookId()
         Title = newTitle
@@ -165,11 +166,16 @@ Public Class NoteWindow
     End Sub
 
     Private Sub XAMLRichTextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
+        If mLoading Then Exit Sub
         mContentChanged = True
         ScheduleSave()
     End Sub
 
+    ''' <summary>
+    ''' Placing the window while it opens is no change.
+    ''' </summary>
     Private Sub NoteWindow_BoundsChanged(sender As Object, e As EventArgs)
+        If mLoading OrElse Not IsLoaded Then Exit Sub
         mBoundsChanged = True
         ScheduleSave()
     End Sub

@@ -424,8 +424,8 @@ Public Class NoteWindowViewModel
             Me.mNoteWindow.MetroNotification.Show(Constants.constMissingRecipientTitle, Constants.constMissingRecipientBody, Constants.constShowNotificationSeconds)
             Exit Sub
         End If
-        Me.mNoteWindow.MetroNotification.Show(Constants.constMailSendingTitle, Constants.constMailSendingBody)
         Me.mNoteWindow.SaveNote()
+        Me.mNoteWindow.MetroNotification.Show(Constants.constMailSendingTitle, Constants.constMailSendingBody)
         Dim title As String = Me.mNoteWindow.Title
         Dim attachmentPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Tools.SanitizeFilename(title) & ".rtf")
         Call New NoteHelper().ExportToRtf(Me.mNoteWindow.NoteId, title, attachmentPath)

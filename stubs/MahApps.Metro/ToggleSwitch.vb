@@ -1,14 +1,9 @@
 ' Stand-in for MahApps.Metro's ToggleSwitch (the library is not served here): a two-state toggle
-' with IsChecked and the Checked and Unchecked events of WPF's ToggleButton.
+' with IsChecked and the Checked and Unchecked events, drawn as a check box.
 Namespace MahApps.Metro.Controls
 
     Public Class ToggleSwitch
-        Inherits System.Windows.Controls.Primitives.ToggleButton
-
-        Shared Sub New()
-            DefaultStyleKeyProperty.OverrideMetadata(GetType(ToggleSwitch), New System.Windows.FrameworkPropertyMetadata(GetType(System.Windows.Controls.CheckBox)))
-        End Sub
-
+        Inherits System.Windows.Controls.CheckBox
     End Class
 
 End Namespace
