@@ -35,14 +35,18 @@ Public Module InterCom
 
     Private Sub Listen()
         Do
-            Using pipe As New NamedPipeServerStream(constAppName, PipeDirection.In)
-                pipe.WaitForConnection()
-                Using reader As New StreamReader(pipe)
-                    Dim arg1 As String = reader.ReadLine()
-                    Dim arg2 As String = reader.ReadLine()
-                    Application.Current.Dispatcher.BeginInvoke(New Action(Sub() Act(arg1, arg2)))
+            ' A launch that breaks off while sending is dropped; the next one is listened for.
+            Try
+                Using pipe As New NamedPipeServerStream(constAppName, PipeDirection.In)
+                    pipe.WaitForConnection()
+                    Using reader As New StreamReader(pipe)
+                        Dim arg1 As String = reader.ReadLine()
+                        Dim arg2 As String = reader.ReadLine()
+                        Application.Current.Dispatcher.BeginInvoke(New Action(Sub() Act(arg1, arg2)))
+                    End Using
                 End Using
-            End Using
+            Catch ex As IOException
+            End Try
         Loop
     End Sub
 
