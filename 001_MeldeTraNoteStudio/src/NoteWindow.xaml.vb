@@ -102,7 +102,7 @@ Public Class NoteWindow
         mSaveTimer.Stop()
         If mContentChanged Then
             SaveNote()
-        ElseIf mBoundsChanged AndAlso Not RequiresAttention Then
+        ElseIf mBoundsChanged Then
             mBoundsChanged = False
             Call New NoteHelper().UpdateNoteParameters(mNote.Id, Width, Height, Top, Left, WindowState = WindowState.Maximized)
         End If
