@@ -184,7 +184,7 @@ Public Class NoteWindow
     ''' Closing saves the note; a note that can't be saved keeps its window open.
     ''' </summary>
     Private Sub NoteWindow_Closing(sender As Object, e As ComponentModel.CancelEventArgs)
-        If (mContentChanged OrElse RequiresAttention) AndAlso Not SaveNote() Then
+        If mContentChanged AndAlso Not SaveNote() Then
             e.Cancel = True
             Exit Sub
         End If
