@@ -18,8 +18,9 @@ Class Application
             My.Settings.Save()
         End If
 
-        ' Reset 'Open' jump list state
+        ' Reset 'Open' and 'New' jump list state
         My.Settings.OpenFromJumpList = ""
+        My.Settings.NewFromJumpList = False
 
         ' Empty jump list
         Dim appJumpList As New JumpList()

@@ -30,6 +30,7 @@ Public Class NoteTests
         Assert.Equal({"Today's"}, Titles("0", "", "today"))
         Assert.Equal({"Yesterday's"}, Titles("0", "", "yesterday"))
         Assert.Equal({"Today's"}, Titles("0", "", "flagged"))
+        Assert.Contains("Today's", Titles("0", "", "thisweek"))
         Assert.Equal({"Old", "Today's", "Yesterday's"}, Titles("0", ""))
         Assert.Equal({"Today's", "Yesterday's", "Old"}, Titles("0", "", byLastChange:=True))
 
