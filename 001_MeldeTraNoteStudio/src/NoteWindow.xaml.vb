@@ -158,11 +158,28 @@ Public Class NoteWindow
         Close()
     End Sub
 
+    ''' <summary>
+    ''' A new list of notebooks is no change: the box empties while the list is replaced, and a
+    ''' deleted notebook has already left its notes unfiled in the store.
+    ''' </summary>
     Private Sub ViewModel_PropertyChanged(sender As Object, e As ComponentModel.PropertyChangedEventArgs)
-        If e.PropertyName = "TitleText" OrElse (e.PropertyName = "SelectedNotebook" AndAlso SelectedNotebookId() <> mNote.NotebookId) Then
+        If e.PropertyName = "Notebooks" AndAlso Not ViewModel.Notebooks.Any(Function(nb) nb.Id = mNote.NotebookId) Then
+            mNote.NotebookId = ""
+        ElseIf e.PropertyName = "TitleText" OrElse (e.PropertyName = "SelectedNotebook" AndAlso ViewModel.SelectedNotebook IsNot Nothing AndAlso SelectedNotebookId() <> mNote.NotebookId) Then
             mContentChanged = True
             ScheduleSave()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Runs a change of the document that is no edit of the note, such as making or recolouring
+    ''' links.
+    ''' </summary>
+    Public Sub ChangeWithoutEdit(ByVal iChange As Action)
+        Dim wasLoading As Boolean = mLoading
+        mLoading = True
+        iChange()
+        mLoading = wasLoading
     End Sub
 
     Private Sub XAMLRichTextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
@@ -210,21 +227,24 @@ Public Class NoteWindow
     End Function
 
     ''' <summary>
-    ''' Turns each finished word (one followed by white space) that holds a link into a Hyperlink
-    ''' in LinkColor. A new link splits its run, so the runs are read again after each one.
+    ''' Turns each finished word (one followed by white space, or ending its paragraph, that the
+    ''' caret is not in) that holds a link into a Hyperlink in LinkColor. A new link splits its run,
+    ''' so the runs are read again after each one.
     ''' </summary>
     Private Sub MakeLinks()
-        Dim wasLoading As Boolean = mLoading
-        mLoading = True
-        Do While MakeNextLink()
-        Loop
-        mLoading = wasLoading
+        ChangeWithoutEdit(Sub()
+                              Do While MakeNextLink()
+                              Loop
+                          End Sub)
     End Sub
 
     Private Function MakeNextLink() As Boolean
         For Each textRun In Tools.GetVisuals(XAMLRichTextBox.Document).OfType(Of Run)().ToList()
             If Tools.FindAncestor(Of Hyperlink)(textRun) IsNot Nothing Then Continue For
-            For Each word As Match In Regex.Matches(textRun.Text, "\S+(?=\s)")
+            Dim endsParagraph As Boolean = New TextRange(textRun.ContentEnd, textRun.ContentEnd.Paragraph.ContentEnd).Text = ""
+            Dim caretOffset As Integer = textRun.ContentStart.GetOffsetToPosition(XAMLRichTextBox.CaretPosition)
+            For Each word As Match In Regex.Matches(textRun.Text, If(endsParagraph, "\S+(?=\s|$)", "\S+(?=\s)"))
+                If caretOffset >= word.Index AndAlso caretOffset <= word.Index + word.Length Then Continue For
                 Dim linkMatch As Match = FindLink(word.Value)
                 If linkMatch IsNot Nothing Then
                     Dim linkStart As TextPointer = textRun.ContentStart.GetPositionAtOffset(word.Index + linkMatch.Index)

@@ -486,22 +486,28 @@ Public Class NoteWindowViewModel
 
     ''' <summary>
     ''' Links already in the document keep their old brush until recoloured here. LinkColor must be
-    ''' a string ColorConverter can parse.
+    ''' a string ColorConverter can parse. An unchanged colour changes nothing, and recolouring is
+    ''' no edit of the note.
     ''' </summary>
     Sub ThemeChangedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
+        If My.Settings.AccentColor = Me.LinkColor Then Exit Sub
         Me.LinkColor = My.Settings.AccentColor
 
-        For Each link In Tools.GetVisuals(Me.XAMLRichTextBox.Document).OfType(Of Documents.Hyperlink)()
-            With link
-                .Foreground = New SolidColorBrush() With {.Color = ColorConverter.ConvertFromString(Me.LinkColor)}
-            End With
-        Next
+        Me.mNoteWindow.ChangeWithoutEdit(
+            Sub()
+                For Each link In Tools.GetVisuals(Me.XAMLRichTextBox.Document).OfType(Of Documents.Hyperlink)()
+                    With link
+                        .Foreground = New SolidColorBrush() With {.Color = ColorConverter.ConvertFromString(Me.LinkColor)}
+                    End With
+                Next
+            End Sub)
 
     End Sub
 
     ''' <summary>
-    ''' The selection is read before Notebooks is replaced and assigned back afterwards. This also
-    ''' re-raises SelectedNotebook and refreshes SelectedNotebookUpper.
+    ''' The selection is read before Notebooks is replaced and found again by Id afterwards, so a
+    ''' renamed notebook shows its new title and a deleted one gives Unfiled. This also re-raises
+    ''' SelectedNotebook and refreshes SelectedNotebookUpper.
     ''' </summary>
     Sub RefreshNotebooks()
 
@@ -514,7 +520,7 @@ Public Class NoteWindowViewModel
         For Each nb As Notebook In nH.GetNotebooks()
             Me.Notebooks.Add(New Notebook With {.Id = nb.Id, .Title = nb.Title})
         Next
-        Me.SelectedNotebook = selectedNotebook
+        Me.SelectedNotebook = If(selectedNotebook Is Nothing, Nothing, If(Me.Notebooks.FirstOrDefault(Function(nb) nb.Id = selectedNotebook.Id), Me.Notebooks(0)))
     End Sub
 
     ''' <summary>
