@@ -432,9 +432,7 @@ Public Class NoteHelper
             Select Case iNoteFilter
                 Case "today" : noteQueryable = noteQueryable.Where(Function(n) Tools.CountDays(n.ModificationDate, Now) = 0)
                 Case "yesterday" : noteQueryable = noteQueryable.Where(Function(n) Tools.CountDays(n.ModificationDate, Now.AddDays(-1)) = 0)
-                ' The week starts on Monday. DayOfWeek counts from Sunday = 0, so Sunday counts as 7.
-                ' On a Wednesday (3), notes for which CountDays returns 0, 1 or 2 pass.
-                Case "thisweek" : noteQueryable = noteQueryable.Where(Function(n) Tools.CountDays(n.ModificationDate, Now) < If(Now.DayOfWeek = DayOfWeek.Sunday, 7, Now.DayOfWeek))
+                Case "thisweek" : noteQueryable = noteQueryable.Where(Function(n) Tools.IsThisWeek(n.ModificationDate, Now))
                 Case "flagged" : noteQueryable = noteQueryable.Where(Function(n) n.Flagged)
                 Case Else
             End Select
@@ -491,7 +489,7 @@ Public Class NoteHelper
                 oAllNotesCount += 1
                 If Tools.CountDays(n.ModificationDate, Now) = 0 Then oTodayNotesCount += 1
                 If Tools.CountDays(n.ModificationDate, Now.AddDays(-1)) = 0 Then oYesterdayNotesCount += 1
-                If Tools.CountDays(n.ModificationDate, Now) < If(Now.DayOfWeek = DayOfWeek.Sunday, 7, Now.DayOfWeek) Then oThisWeekNotesCount += 1
+                If Tools.IsThisWeek(n.ModificationDate, Now) Then oThisWeekNotesCount += 1
                 If n.Flagged Then oFlaggedNotesCount += 1
             Next
         End If

@@ -98,6 +98,14 @@ Public Module Tools
     End Function
 
     ''' <summary>
+    ''' True when iDate falls in iNow's week, which starts on Monday. DayOfWeek counts from Sunday = 0,
+    ''' so Sunday counts as 7: on a Wednesday (3), dates for which CountDays returns 0, 1 or 2 pass.
+    ''' </summary>
+    Public Function IsThisWeek(ByVal iDate As Date, ByVal iNow As Date) As Boolean
+        Return CountDays(iDate, iNow) < If(iNow.DayOfWeek = DayOfWeek.Sunday, 7, iNow.DayOfWeek)
+    End Function
+
+    ''' <summary>
     ''' The notes list's date text: "Today" or "Yesterday" followed by the time, else the date in
     ''' iFormat. Simple leaves the time out. iFormat's day part is what stands before its first
     ''' space ("dd/MM/yyyy HH:mm" gives "dd/MM/yyyy" and "HH:mm").
