@@ -176,8 +176,12 @@ Partial Public Class MainWindow : Inherits MahApps.Metro.Controls.MetroWindow
         Dim lNotebook = NotebookUnderPointer(e)
         ClearDragOver()
         If lNotebook Is Nothing OrElse Not e.Data.GetDataPresent(GetType(String)) Then Exit Sub
-        Call New NoteHelper().UpdateNotebookByDragDrop(CStr(e.Data.GetData(GetType(String))), lNotebook.Id)
+        Dim lNoteId = CStr(e.Data.GetData(GetType(String)))
+        Call New NoteHelper().UpdateNotebookByDragDrop(lNoteId, lNotebook.Id)
         CType(DataContext, MainWindowViewModel).RefreshNotes()
+        For Each lWindow In Application.Current.Windows.OfType(Of NoteWindow)().Where(Function(w) w.NoteId = lNoteId)
+            lWindow.ShowStoredNotebook()
+        Next
     End Sub
 
 

@@ -150,6 +150,15 @@ Public Class NoteWindow
     End Function
 
     ''' <summary>
+    ''' Shows the notebook that the store holds for the note, after it was dropped on one in the
+    ''' main window; nothing is saved.
+    ''' </summary>
+    Public Sub ShowStoredNotebook()
+        mNote.NotebookId = New NoteHelper().GetNoteById(mNote.Id).NotebookId
+        ViewModel.SelectedNotebook = If(ViewModel.Notebooks.FirstOrDefault(Function(nb) nb.Id = mNote.NotebookId), ViewModel.Notebooks(0))
+    End Sub
+
+    ''' <summary>
     ''' Closes the window of a deleted note without saving it.
     ''' </summary>
     Public Sub CloseWithoutSaving()

@@ -505,21 +505,22 @@ Public Class NoteWindowViewModel
     End Sub
 
     ''' <summary>
-    ''' The selection is read before Notebooks is replaced and found again by Id afterwards, so a
-    ''' renamed notebook shows its new title and a deleted one gives Unfiled. This also re-raises
-    ''' SelectedNotebook and refreshes SelectedNotebookUpper.
+    ''' Notebooks is replaced only by the complete list. The selection is read before and found
+    ''' again by Id afterwards, so a renamed notebook shows its new title and a deleted one gives
+    ''' Unfiled. This also re-raises SelectedNotebook and refreshes SelectedNotebookUpper.
     ''' </summary>
     Sub RefreshNotebooks()
 
         Dim selectedNotebook As Notebook = Me.SelectedNotebook
 
         Dim nH As New NotebookHelper
-        Me.Notebooks = New ObservableCollection(Of Notebook)
+        Dim newNotebooks As New ObservableCollection(Of Notebook)
         ' The fixed "Unfiled" entry with Id "0" always comes first, ahead of the stored notebooks.
-        Me.Notebooks.Add(New Notebook With {.Title = "Unfiled", .Id = "0"})
+        newNotebooks.Add(New Notebook With {.Title = "Unfiled", .Id = "0"})
         For Each nb As Notebook In nH.GetNotebooks()
-            Me.Notebooks.Add(New Notebook With {.Id = nb.Id, .Title = nb.Title})
+            newNotebooks.Add(New Notebook With {.Id = nb.Id, .Title = nb.Title})
         Next
+        Me.Notebooks = newNotebooks
         Me.SelectedNotebook = If(selectedNotebook Is Nothing, Nothing, If(Me.Notebooks.FirstOrDefault(Function(nb) nb.Id = selectedNotebook.Id), Me.Notebooks(0)))
     End Sub
 
