@@ -74,8 +74,7 @@ Public Class NoteWindow
         If mNote.Maximized Then WindowState = WindowState.Maximized
 
         ViewModel.RefreshNotebooks()
-        ViewModel.NotebookTitle = If(nbh.GetNotebookTitle(mNote.NotebookId), constUnfiledNotebookName)
-        ViewModel.SelectedNotebook = ViewModel.Notebooks.FirstOrDefault(Function(nb) nb.Title = ViewModel.NotebookTitle)
+        SelectNoteNotebook()
         ViewModel.TitleText = mNote.Title
         ViewModel.SearchText = iSearchText
         AddHandler ViewModel.PropertyChanged, AddressOf ViewModel_PropertyChanged
@@ -155,6 +154,13 @@ Public Class NoteWindow
     ''' </summary>
     Public Sub ShowStoredNotebook()
         mNote.NotebookId = New NoteHelper().GetNoteById(mNote.Id).NotebookId
+        SelectNoteNotebook()
+    End Sub
+
+    ''' <summary>
+    ''' Selects the note's notebook in the box by Id, or Unfiled when the note has none.
+    ''' </summary>
+    Private Sub SelectNoteNotebook()
         ViewModel.SelectedNotebook = If(ViewModel.Notebooks.FirstOrDefault(Function(nb) nb.Id = mNote.NotebookId), ViewModel.Notebooks(0))
     End Sub
 
