@@ -56,9 +56,9 @@ Public Class Windows8SearchBox
         ' The assembly name is read at run time so the pack URI points into this control's
         ' assembly, not the host application's.
         If (Not SearchTextBox.Text Is Nothing AndAlso Not SearchTextBox.Text.Equals("")) Then
-            URI = "pack://application:,,,/" & System.Reflection.Assembly.GetExecutingAssembly.GetName.ToString & ";component/Resources/CancelSearch.png"
+            URI = "pack://application:,,,/" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & ";component/Resources/CancelSearch.png"
         Else
-            URI = "pack://application:,,,/" & System.Reflection.Assembly.GetExecutingAssembly.GetName.ToString & ";component/Resources/SearchGlass.png"
+            URI = "pack://application:,,,/" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & ";component/Resources/SearchGlass.png"
 
         End If
 
