@@ -1073,8 +1073,9 @@ Public Class MainWindowViewModel
 #Region "ApplyTheme"
 
     Public Sub ApplyThemeExecute(ByVal param As Object)
-        ' The command parameter is the theme name; only Name is set on the new instance.
-        SelectedTheme = New ThemeViewModel With {.Name = param}
+        ' The command parameter is the theme name; the matching theme button carries its
+        ' AccentColor.
+        SelectedTheme = ThemeButtons.First(Function(t) t.Name.Equals(param))
 
         Me.OptionsChanged = True
 
@@ -1528,7 +1529,8 @@ Public Class MainWindowViewModel
 #Region "DeleteNote"
 
     Public Sub DeleteNoteExecute()
-
+        ' The Delete key in the notes list runs this without asking CanExecute.
+        If SelectedNote Is Nothing Then Exit Sub
 
         Dim c As New ConfirmWindow("Delete note", "Are you sure you want to delete the note " + Chr(34) + SelectedNote.Title + Chr(34) + "?", Application.Current.FindResource("Language_Button_Yes").ToString.ToLower(), Application.Current.FindResource("Language_Button_No").ToString.ToLower())
         c.Owner = Application.Current.MainWindow
@@ -1655,8 +1657,8 @@ Public Class MainWindowViewModel
     End Sub
 
     Public Function CanEditNotebookExecute() As Boolean
-
-        Return True
+        ' A cancelled new notebook leaves no notebook selected.
+        Return mSelectedNotebook IsNot Nothing
     End Function
 
     Public ReadOnly Property EditNotebook As ICommand

@@ -227,9 +227,9 @@ Public Class NoteHelper
     Public Sub LoadNote(iDoc As FlowDocument, iNote As Note)
         Dim NotesDirectoryPath As String = IO.Path.Combine(GetSavePath(), Constants.constNotesSubDir)
         Dim tr = New System.Windows.Documents.TextRange(iDoc.ContentStart, iDoc.ContentEnd)
-        Dim fs As New FileStream(IO.Path.Combine(NotesDirectoryPath, iNote.Id & ".xaml"), FileMode.Open)
-        tr.Load(fs, DataFormats.XamlPackage)
-        fs.Close()
+        Using fs As New FileStream(IO.Path.Combine(NotesDirectoryPath, iNote.Id & ".xaml"), FileMode.Open)
+            tr.Load(fs, DataFormats.XamlPackage)
+        End Using
     End Sub
 
     ''' <summary>
@@ -561,6 +561,7 @@ Public Class NoteHelper
         Dim tr = New TextRange(noteDocument.ContentStart, noteDocument.ContentEnd)
         Using ms As New MemoryStream()
             tr.Save(ms, DataFormats.Rtf)
+            ms.Position = 0
             Dim trAppend = New TextRange(mergedDocument.ContentEnd, mergedDocument.ContentEnd)
             trAppend.Load(ms, DataFormats.Rtf)
             ms.Close()
@@ -667,9 +668,9 @@ Public Class NoteHelper
         Dim id = Guid.NewGuid().ToString
         Dim noteDocument = New FlowDocument()
         Dim tr = New TextRange(noteDocument.ContentStart, noteDocument.ContentEnd)
-        Dim fs As New FileStream(IO.Path.Combine(tempFilesPath, zipRoot & ".xaml"), FileMode.Open)
-        tr.Load(fs, DataFormats.XamlPackage)
-        fs.Close()
+        Using fs As New FileStream(IO.Path.Combine(tempFilesPath, zipRoot & ".xaml"), FileMode.Open)
+            tr.Load(fs, DataFormats.XamlPackage)
+        End Using
         Dim trAppend = New TextRange(noteDocument.ContentStart, noteDocument.ContentEnd)
         Dim textText = ""
         Using ms As New MemoryStream()

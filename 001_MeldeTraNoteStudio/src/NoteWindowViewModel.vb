@@ -571,7 +571,7 @@ Public Class NoteWindowViewModel
                     If (tp.GetPointerContext(LogicalDirection.Forward) = TextPointerContext.Text) Then
                         Dim runtext As String = tp.GetTextInRun(LogicalDirection.Forward).ToLower
                         While runtext.ToLower.Contains(word.ToLower)
-                            Dim index As Integer = runtext.IndexOf(word.ToLower)
+                            Dim index As Integer = runtext.IndexOf(word.ToLower, StringComparison.Ordinal)
                             If index >= 0 Then
 
                                 ' index counts from the current tp, because runtext is re-read

@@ -33,7 +33,7 @@ Public Class NotebookHelper
 			Dim noteStudioStructureDocument As XDocument = XDocument.Load(xmlStructureFilePath)
 			Try
 				' One element with a missing attribute or an unparsable CreationDate makes the
-				' whole call return Nothing.
+				' whole call return an empty list.
 				notebooks = (From x As XElement In noteStudioStructureDocument.Element("NoteStudio").Element("Notebooks").Elements("Notebook") Order By x.Attribute("Title").Value Select New Notebook With {
 					.Id = x.Attribute("Id").Value,
 					.Title = x.Attribute("Title").Value,
@@ -44,10 +44,10 @@ Public Class NotebookHelper
 				oTotalNotebooks = notebooks.Count
 				Return notebooks
 			Catch ex As Exception
-				Return Nothing
+				Return notebooks
 			End Try
 		Else
-			Return Nothing
+			Return notebooks
 		End If
 	End Function
 

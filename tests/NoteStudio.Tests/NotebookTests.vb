@@ -28,6 +28,10 @@ Public Class NotebookTests
         Assert.Equal({"Home"}, nh.GetNotebooks().Select(Function(n) n.Title))
         Dim unfiled = New NoteHelper().GetNotes(New Notebook With {.Id = "1"}, "", total, False, "")
         Assert.Equal({"Plan"}, unfiled.Select(Function(n) n.Title))
+
+        ' With no store file there are no notebooks, so none exists.
+        File.Delete(IndexPath)
+        Assert.False(nh.NotebookExists(New Notebook With {.Title = "Home"}))
     End Sub
 
     <Fact>
