@@ -59,11 +59,7 @@ Public Class NoteHelper
 
         Dim tr As New TextRange(iDocument.ContentStart, iDocument.ContentEnd)
         'Add note to xml file used for Note Studio
-        textContent = ""
-        Using ms As New MemoryStream()
-            tr.Save(ms, DataFormats.Text)
-            textContent = tr.Text
-        End Using
+        textContent = tr.Text
 
         noteStudioXmlFilePath = IO.Path.Combine(GetSavePath(), Constants.constNoteStudioXmlFileName)
         xmlDocument = XDocument.Load(noteStudioXmlFilePath)
@@ -114,7 +110,6 @@ Public Class NoteHelper
     End Sub
 
     Public Sub UpdateNotebookByDragDrop(iId As String, iNotebookId As String)
-        Dim textContent = ""
         Dim notebookId As String
         ' The ids "0" (All Notes) and "1" (Unfiled) both store an empty NotebookId, so dropping a
         ' note on either moves it to Unfiled.
@@ -135,11 +130,8 @@ Public Class NoteHelper
     End Sub
 
     Public Sub UpdateNoteParameters(iId As String, iWidth As Double, iHeight As Double, iTop As Double, iLeft As Double, iMaximized As Boolean)
-        Dim NotesDirectoryPath As String = IO.Path.Combine(GetSavePath(), Constants.constNotesSubDir)
-        Dim currentDate As Date = Now
         Dim noteStudioXmlFilePath As String = IO.Path.Combine(GetSavePath(), Constants.constNoteStudioXmlFileName)
         Dim xmlDocument As XDocument = XDocument.Load(noteStudioXmlFilePath)
-        Dim text = ""
 
         Dim noteElement = (From n In xmlDocument.Element("NoteStudio").Element("Notes").Elements("Note") Where n.Attribute("Id").Value.Equals(iId) Select n).FirstOrDefault()
         ' Unknown ids are ignored, not reported.
@@ -159,11 +151,8 @@ Public Class NoteHelper
     End Sub
 
     Public Sub UpdateNoteFlag(iId As String, iFlagged As Boolean)
-        Dim NotesDirectoryPath As String = IO.Path.Combine(GetSavePath(), Constants.constNotesSubDir)
-        Dim currentDate As Date = Now
         Dim noteStudioXmlFilePath As String = IO.Path.Combine(GetSavePath(), Constants.constNoteStudioXmlFileName)
         Dim xmlDocument As XDocument = XDocument.Load(noteStudioXmlFilePath)
-        Dim text = ""
 
         Dim noteElement = (From n In xmlDocument.Element("NoteStudio").Element("Notes").Elements("Note") Where n.Attribute("Id").Value.Equals(iId) Select n).FirstOrDefault()
         If noteElement Is Nothing Then Exit Sub
@@ -185,12 +174,7 @@ Public Class NoteHelper
             notebookId = ""
         End If
         Dim tr As New TextRange(iDocument.ContentStart, iDocument.ContentEnd)
-        Dim textContent = ""
-
-        Using ms As New MemoryStream()
-            tr.Save(ms, DataFormats.Text)
-            textContent = tr.Text
-        End Using
+        Dim textContent = tr.Text
 
         Dim noteElement = (From n In xmlDocument.Element("NoteStudio").Element("Notes").Elements("Note") Where n.Attribute("Id").Value.Equals(iId) Select n).FirstOrDefault()
         ' Exits before anything is written, so an unknown id leaves both the index and the Notes
@@ -599,7 +583,6 @@ Public Class NoteHelper
         End If
 
         'Save to Temp note studio Xml file
-        Dim currentDate As Date = Now
         Dim xmlDocument = XDocument.Load(tempNoteStudioFilePath)
         ' The Text attribute is not copied; ImportNoteStudioFile rebuilds it from the body.
         xmlDocument.Element("Meta").Add(
@@ -639,8 +622,6 @@ Public Class NoteHelper
 
     Public Sub ImportNoteStudioFile(iNoteStudioFile As String)
         Dim tempFilesPath = Path.GetTempPath()
-        Dim noteStudioXmlFilePath As String = IO.Path.Combine(GetSavePath(), Constants.constNotesSubDir)
-        Dim noteStudioMetaFilePath As String = IO.Path.Combine(GetSavePath(), Constants.constNoteStudioXmlFileName)
         Dim zipRoot As String = ""
         Using zip As ZipFile = ZipFile.Read(iNoteStudioFile)
             zipRoot = zip.ElementAt(0).FileName
@@ -670,12 +651,6 @@ Public Class NoteHelper
         Dim tr = New TextRange(noteDocument.ContentStart, noteDocument.ContentEnd)
         Using fs As New FileStream(IO.Path.Combine(tempFilesPath, zipRoot & ".xaml"), FileMode.Open)
             tr.Load(fs, DataFormats.XamlPackage)
-        End Using
-        Dim trAppend = New TextRange(noteDocument.ContentStart, noteDocument.ContentEnd)
-        Dim textText = ""
-        Using ms As New MemoryStream()
-            trAppend.Save(ms, DataFormats.Text)
-            textText = trAppend.Text
         End Using
         Dim xmlDocument = XDocument.Load(IO.Path.Combine(tempFilesPath, zipRoot & ".xml"))
         ' Throws when Meta holds no Note element, since FirstOrDefault then returns Nothing.
