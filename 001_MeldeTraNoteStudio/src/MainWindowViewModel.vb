@@ -7,7 +7,6 @@ Imports System.Windows.Documents
 Imports System.Windows.Input
 Imports System.Windows.Threading
 Imports Ionic.Zip
-Imports MeldeTra.NoteStudio.Settings
 Imports Microsoft.Win32
 Imports System.ComponentModel
 
@@ -683,7 +682,6 @@ Public Class MainWindowViewModel
             mSelectedNotebook = value
             NotifyPropertyChanged("SelectedNotebook")
             Try
-                Dim l As New NoteHelper
                 ' The field is already set, so RefreshNotes lists the notes of the new notebook.
                 ' If value is Nothing, RefreshNotes assigns the default notebook, and that nested
                 ' assignment sets NewNoteText to "New note". The Id check on the Nothing value
@@ -955,7 +953,6 @@ Public Class MainWindowViewModel
         SelectedNotebook = New NotebookViewModel With {.Title = constDefaultNotebooks(0), .Id = "0"}
         NewNoteText = "New note"
 
-        Dim n As New NoteHelper
         NoteFilter = ""
         RefreshNotes()
         ' 0.2 s gives an interval of 200 ms; the colorization timer below polls every 1000 ms.
@@ -1000,14 +997,13 @@ Public Class MainWindowViewModel
             ' The folder is probed by creating a file with a fresh Guid name. The path is accepted
             ' only if that write succeeds, so a folder without write access never becomes the
             ' storage path.
-            Dim g As Guid = Guid.NewGuid()
-            Dim s1 As String = g.ToString()
+            Dim probeFileName As String = Guid.NewGuid().ToString()
 
             Try
-                Using sw = New StreamWriter(System.IO.Path.Combine(folderName, s1), False)
+                Using sw = New StreamWriter(System.IO.Path.Combine(folderName, probeFileName), False)
                     ' The StreamWriter constructor has just created the file, so this check passes
                     ' whenever the constructor did not throw.
-                    If File.Exists(System.IO.Path.Combine(folderName, s1)) Then
+                    If File.Exists(System.IO.Path.Combine(folderName, probeFileName)) Then
 
                         DirectCast(Application.Current.MainWindow, MainWindow).MetroNotification.ConditionalHide(constAccessDeniedErrorBody)
                         ' Every window other than the main one is closed once a new path is
@@ -1027,7 +1023,7 @@ Public Class MainWindowViewModel
             End Try
             ' This runs whether or not the probe succeeded. File.Delete does not throw when the
             ' file does not exist.
-            File.Delete(System.IO.Path.Combine(folderName, s1))
+            File.Delete(System.IO.Path.Combine(folderName, probeFileName))
         End If
 
     End Sub
@@ -1197,7 +1193,6 @@ Public Class MainWindowViewModel
             ThemesHelp = constThemesHelp
             ThemesHelpLink = Tools.GetThemesHelpLink
             Tools.InitializeFiles()
-            Dim n As New NoteHelper
 
             ' Lists are reloaded only when RefreshLists was set. The flag is reset first, so each
             ' request causes one reload.
@@ -1248,12 +1243,10 @@ Public Class MainWindowViewModel
         If c.DialogResult.HasValue And c.DialogResult.Value Then
             If c.ResponseText IsNot Nothing AndAlso Not c.ResponseText = "" Then
                 Dim nh As New NotebookHelper
-                Dim m As New Notebook With {.Title = c.ResponseText, .CreationDate = Now}
+                Dim nb As New Notebook With {.Title = c.ResponseText, .CreationDate = Now}
                 ' Every notebook gets a new Guid Id. Whether its title clashes with an existing
                 ' notebook is left to NotebookExists.
-                m.Id = Guid.NewGuid().ToString
-                Dim nb As Notebook
-                nb = m
+                nb.Id = Guid.NewGuid().ToString
 
                 Try
                     If Not nh.NotebookExists(nb) Then
@@ -1436,15 +1429,15 @@ Public Class MainWindowViewModel
         ' list; the matching Can method applies the same test so the command is disabled for them.
         If obj IsNot Nothing AndAlso Not constDefaultNotebooks.Contains(TryCast(obj, String)) Then
             Dim nh As New NotebookHelper
-            Dim t As String = TryCast(obj, String)
+            Dim title As String = TryCast(obj, String)
             ' Storage is addressed by Id, so the title is resolved first.
-            Dim n As String = nh.GetNotebookId(t)
-            Dim c As New ConfirmWindow("Delete notebook", "Are you sure you want to delete the notebook " + Chr(34) + t + Chr(34) + "? The notes in this notebook will not be deleted, they will just become unfiled.", Application.Current.FindResource("Language_Button_Yes").ToString.ToLower(), Application.Current.FindResource("Language_Button_No").ToString.ToLower())
+            Dim notebookId As String = nh.GetNotebookId(title)
+            Dim c As New ConfirmWindow("Delete notebook", "Are you sure you want to delete the notebook " + Chr(34) + title + Chr(34) + "? The notes in this notebook will not be deleted, they will just become unfiled.", Application.Current.FindResource("Language_Button_Yes").ToString.ToLower(), Application.Current.FindResource("Language_Button_No").ToString.ToLower())
             c.Owner = Application.Current.MainWindow
             c.ShowDialog()
             If c.DialogResult.HasValue And c.DialogResult.Value Then
-                nh.DeleteNotebook(n)
-                nh.RemoveNotebook(n)
+                nh.DeleteNotebook(notebookId)
+                nh.RemoveNotebook(notebookId)
                 RefreshNotebooks()
                 ' After a delete, the first fixed notebook (Id "0") is selected, which also
                 ' refreshes the notes.
@@ -1480,8 +1473,8 @@ Public Class MainWindowViewModel
         ' the same test.
         If obj IsNot Nothing AndAlso Not constDefaultNotebooks.Contains(TryCast(obj, String)) Then
             Dim nh As New NotebookHelper
-            Dim n As String = TryCast(obj, String)
-            Dim c As New InputWindow("Edit notebook", "Enter a new name for the notebook " + Chr(34) + n + Chr(34), n, Application.Current.FindResource("Language_Button_Ok").ToString.ToLower(), Application.Current.FindResource("Language_Button_Cancel").ToString.ToLower())
+            Dim title As String = TryCast(obj, String)
+            Dim c As New InputWindow("Edit notebook", "Enter a new name for the notebook " + Chr(34) + title + Chr(34), title, Application.Current.FindResource("Language_Button_Ok").ToString.ToLower(), Application.Current.FindResource("Language_Button_Cancel").ToString.ToLower())
             c.Owner = Application.Current.MainWindow
             c.ShowDialog()
             If c.DialogResult.HasValue And c.DialogResult.Value Then
@@ -1489,7 +1482,7 @@ Public Class MainWindowViewModel
 
                     If Not nh.NotebookExists(New Notebook With {.Title = c.ResponseText}) Then
                         ' The notebook is renamed by its current title, not by Id.
-                        nh.UpdateNotebook(n, c.ResponseText)
+                        nh.UpdateNotebook(title, c.ResponseText)
                         RefreshNotebooks()
                     Else
                         DirectCast(Application.Current.MainWindow, MainWindow).MetroNotification.Show(constNotebookAlreadyExistsErrorTitle, constNotebookAlreadyExistsErrorBody, constShowNotificationSeconds)
@@ -1574,7 +1567,7 @@ Public Class MainWindowViewModel
 
         Else
             Try
-                Dim bw As NoteWindow
+                Dim newNoteWindow As NoteWindow
                 For Each item In Application.Current.Windows
                     Dim w = CType(item, Window)
                     ' A note already open in a window is restored and raised instead of opened a
@@ -1585,8 +1578,8 @@ Public Class MainWindowViewModel
                         Return
                     End If
                 Next
-                bw = New NoteWindow(SelectedNote.Title, "", "", SearchText, False)
-                bw.SetTopmost()
+                newNoteWindow = New NoteWindow(SelectedNote.Title, "", "", SearchText, False)
+                newNoteWindow.SetTopmost()
             Catch ex As Exception
                 DirectCast(Application.Current.MainWindow, MainWindow).MetroNotification.Show(constNoteCannotBeOpenedErrorTitle, constNoteCannotBeOpenedErrorBody, constShowNotificationSeconds)
 
@@ -1674,29 +1667,27 @@ Public Class MainWindowViewModel
         Try
 
 
-            Dim d As New NoteHelper
+            Dim nh As New NoteHelper
             ' Titles count up from the stored untitled count; with a count of 2, the new note is
             ' "New note 3".
-            Dim tmpTitle As String = "New note " + Convert.ToString(d.GetUntitledCount() + 1)
+            Dim title As String = "New note " + Convert.ToString(nh.GetUntitledCount() + 1)
 
 
-            Dim fc As New FlowDocument
-
-            Dim bw As NoteWindow
-            Dim tmpNotebook As String = ""
+            Dim newNoteWindow As NoteWindow
+            Dim notebookTitle As String = ""
             ' Notes created while a fixed notebook, or no notebook, is selected get an empty
             ' notebook title.
             If Not SelectedNotebook Is Nothing AndAlso Not SelectedNotebook.IsFixedNotebook Then
 
-                tmpNotebook = SelectedNotebook.Title
+                notebookTitle = SelectedNotebook.Title
             Else
             End If
 
-            bw = New NoteWindow(tmpTitle, "", tmpNotebook, SearchText, True)
+            newNoteWindow = New NoteWindow(title, "", notebookTitle, SearchText, True)
             ' The count is increased only after the window was created, so a failure does not use
             ' up a number.
-            d.IncreaseUntitledCount()
-            bw.SetTopmost()
+            nh.IncreaseUntitledCount()
+            newNoteWindow.SetTopmost()
             RefreshNotes()
         Catch ex As Exception
             DirectCast(Application.Current.MainWindow, MainWindow).MetroNotification.Show(constCannotCreateNoteErrorTitle, constCannotCreateNoteErrorBody, constShowNotificationSeconds)
@@ -1805,11 +1796,11 @@ Public Class MainWindowViewModel
         ' Dates use day first and a 24-hour clock.
         Dim modificationDateFormat = "dd/MM/yyyy HH:mm"
 
-        Dim tmpSearchText As String = ""
+        Dim trimmedSearchText As String = ""
         If Not SearchText Is Nothing Then
 
             ' Surrounding blanks are not part of the query.
-            tmpSearchText = SearchText.Trim()
+            trimmedSearchText = SearchText.Trim()
         End If
 
         ' Assigning through the setter starts a nested RefreshNotes. Once that returns, a notebook
@@ -1821,7 +1812,7 @@ Public Class MainWindowViewModel
         ' Notes is cleared and refilled in place, whereas Notebooks is replaced by a new
         ' collection.
         Notes.Clear()
-        For Each n As Note In h.GetNotes(New Notebook With {.Id = SelectedNotebook.Id, .Title = SelectedNotebook.Title, .CreationDate = SelectedNotebook.CreationDate}, tmpSearchText, Total, My.Settings.SortByLastChanged, NoteFilter)
+        For Each n As Note In h.GetNotes(New Notebook With {.Id = SelectedNotebook.Id, .Title = SelectedNotebook.Title, .CreationDate = SelectedNotebook.CreationDate}, trimmedSearchText, Total, My.Settings.SortByLastChanged, NoteFilter)
             Notes.Add(New NoteViewModel With {.Title = n.Title, .Id = n.Id, .NotebookId = n.NotebookId, .OpenDate = n.OpenDate, .OpenDateText = Tools.DateDifference(n.OpenDate, DateTime.Now, modificationDateFormat, False), .ModificationDate = n.ModificationDate, .Flagged = n.Flagged, .ModificationDateText = Tools.DateDifference(n.ModificationDate, DateTime.Now, modificationDateFormat, False), .ModificationDateTextSimple = Tools.DateDifference(n.ModificationDate, DateTime.Now, modificationDateFormat, True)})
 
         Next
@@ -1860,7 +1851,7 @@ Public Class MainWindowViewModel
             My.Settings.AccentColor = c
         Else
 
-            My.Settings.AccentColor = (CType(CType(Application.Current.MainWindow, MainWindow).DataContext, MainWindowViewModel).SelectedTheme.AccentColor)
+            My.Settings.AccentColor = CType(Application.Current.MainWindow.DataContext, MainWindowViewModel).SelectedTheme.AccentColor
         End If
 
         RaiseEvent ThemeChangedEvent(Me, Nothing)
