@@ -18,7 +18,7 @@ Public Class NotebookHelper
 			' Every Note element must carry a NotebookId attribute; a note without one makes
 			' .Value throw. Matching notes are kept but get an empty NotebookId. The notebook
 			' element itself stays in place.
-			Dim notesWithRemovedNotebook As List(Of XElement) = (From x As XElement In document.Element("NoteStudio").Element("Notes").Elements("Note") Where CType(x, XElement).Attribute("NotebookId").Value.Equals(iNotebookId) Select x).ToList()
+			Dim notesWithRemovedNotebook As List(Of XElement) = (From x As XElement In document.Element("NoteStudio").Element("Notes").Elements("Note") Where x.Attribute("NotebookId").Value.Equals(iNotebookId) Select x).ToList()
 			For Each note In notesWithRemovedNotebook
 				note.SetAttributeValue("NotebookId", "")
 			Next
@@ -52,8 +52,8 @@ Public Class NotebookHelper
 	End Function
 
 	Public Function GetNotebooks() As List(Of Notebook)
-		Dim notebooks As Integer
-		Return GetNotebooks(notebooks)
+		Dim totalNotebooks As Integer
+		Return GetNotebooks(totalNotebooks)
 	End Function
 
 	Public Function NotebookExists(iNotebook As Notebook) As Boolean
@@ -71,7 +71,7 @@ Public Class NotebookHelper
 		Dim noteStudioStructureDocument As XDocument = XDocument.Load(xmlStructureFilePath)
 		' Single() throws when no notebook or more than one has this Id, so Ids must be unique.
 		' The exception reaches the caller and the file is not saved.
-		Dim noteBookElementToRemove As XElement = (From x As XElement In noteStudioStructureDocument.Element("NoteStudio").Element("Notebooks").Elements("Notebook") Where CType(x, XElement).Attribute("Id").Value.Equals(iNotebookId) Select x).Single()
+		Dim noteBookElementToRemove As XElement = (From x As XElement In noteStudioStructureDocument.Element("NoteStudio").Element("Notebooks").Elements("Notebook") Where x.Attribute("Id").Value.Equals(iNotebookId) Select x).Single()
 		noteBookElementToRemove.Remove()
 		noteStudioStructureDocument.Save(xmlStructureFilePath)
 	End Sub
@@ -82,7 +82,7 @@ Public Class NotebookHelper
 		' Notebooks are found by title here, so the old title must exist and be unique, or
 		' Single() throws before anything is saved.
 		Dim notebookToChange As XElement = (From x As XElement In d.Element("NoteStudio").Element("Notebooks").Elements("Notebook")
-											Where CType(x, XElement).Attribute("Title").Value.Equals(iOldTitle) Select x).Single()
+											Where x.Attribute("Title").Value.Equals(iOldTitle) Select x).Single()
 		notebookToChange.SetAttributeValue("Title", iNewTitle)
 		d.Save(xmlStructureFilePath)
 	End Sub
@@ -94,7 +94,7 @@ Public Class NotebookHelper
 			' No match or a duplicate title gives Nothing. A missing file still throws, because
 			' Load runs outside the Try.
 			Dim notebook As XElement = (From x As XElement In d.Element("NoteStudio").Element("Notebooks").Elements("Notebook")
-										Where CType(x, XElement).Attribute("Title").Value.Equals(iNotebookTitle) Select x).Single()
+										Where x.Attribute("Title").Value.Equals(iNotebookTitle) Select x).Single()
 			Return notebook.Attribute("Id").Value
 		Catch ex As Exception
 			Return Nothing
@@ -106,7 +106,7 @@ Public Class NotebookHelper
 		Dim d As XDocument = XDocument.Load(xmlStructureFilePath)
 		Try
 			Dim notebook As XElement = (From x As XElement In d.Element("NoteStudio").Element("Notebooks").Elements("Notebook")
-										Where CType(x, XElement).Attribute("Id").Value.Equals(iNotebookId) Select x).Single()
+										Where x.Attribute("Id").Value.Equals(iNotebookId) Select x).Single()
 			Return notebook.Attribute("Title").Value
 		Catch ex As Exception
 			Return Nothing
