@@ -252,7 +252,7 @@ Public Class NoteWindowViewModel
         End Get
         Set(ByVal value As String)
             Me.mLinkColor = value
-            NotifyPropertyChanGed("LinkColor")
+            NotifyPropertyChanged("LinkColor")
         End Set
     End Property
 
@@ -513,11 +513,11 @@ Public Class NoteWindowViewModel
 
         Dim selectedNotebook As Notebook = Me.SelectedNotebook
 
-        Dim nH As New NotebookHelper
+        Dim nh As New NotebookHelper
         Dim newNotebooks As New ObservableCollection(Of Notebook)
         ' The fixed "Unfiled" entry with Id "0" always comes first, ahead of the stored notebooks.
-        newNotebooks.Add(New Notebook With {.Title = "Unfiled", .Id = "0"})
-        For Each nb As Notebook In nH.GetNotebooks()
+        newNotebooks.Add(New Notebook With {.Title = Constants.constUnfiledNotebookName, .Id = "0"})
+        For Each nb As Notebook In nh.GetNotebooks()
             newNotebooks.Add(New Notebook With {.Id = nb.Id, .Title = nb.Title})
         Next
         Me.Notebooks = newNotebooks
@@ -530,9 +530,9 @@ Public Class NoteWindowViewModel
     ''' </summary>
     Sub DoSearch(ByVal range As TextRange)
 
-        Dim penLeft As Windows.Rect = range.Start.GetCharacterRect(LogicalDirection.Forward)
-        Dim penRight As Windows.Rect = range.End.GetCharacterRect(LogicalDirection.Backward)
-        Dim loLocation As Windows.Rect = New Windows.Rect(penLeft.TopLeft, penRight.BottomRight)
+        Dim firstCharacterRect As Windows.Rect = range.Start.GetCharacterRect(LogicalDirection.Forward)
+        Dim lastCharacterRect As Windows.Rect = range.End.GetCharacterRect(LogicalDirection.Backward)
+        Dim matchRect As Windows.Rect = New Windows.Rect(firstCharacterRect.TopLeft, lastCharacterRect.BottomRight)
 
         ' Passing Nothing translates relative to the root of the visual tree, so rectangles are in
         ' window coordinates and go stale after scrolling.
@@ -540,13 +540,13 @@ Public Class NoteWindowViewModel
         Dim BottomRightText As Windows.Point = XAMLRichTextBox.TranslatePoint(New Point(XAMLRichTextBox.ActualWidth, XAMLRichTextBox.ActualHeight), Nothing)
 
         ' The shift of 1 pixel up and left is matched by the -1 in the bounds test below.
-        loLocation.Offset(TopLeftText.X - 1, TopLeftText.Y - 1)
+        matchRect.Offset(TopLeftText.X - 1, TopLeftText.Y - 1)
 
         ' Only matches whose top-left corner lies inside the text box, and at least 10 pixels
         ' above its bottom, get a rectangle. Matches scrolled out of view are still counted.
-        If loLocation.X >= TopLeftText.X - 1 And loLocation.X <= BottomRightText.X And loLocation.Y >= TopLeftText.Y - 1 And loLocation.Y <= BottomRightText.Y - 10 Then
+        If matchRect.X >= TopLeftText.X - 1 And matchRect.X <= BottomRightText.X And matchRect.Y >= TopLeftText.Y - 1 And matchRect.Y <= BottomRightText.Y - 10 Then
 
-            Me.SearchRectangles.Add(loLocation)
+            Me.SearchRectangles.Add(matchRect)
         End If
     End Sub
 
@@ -604,8 +604,6 @@ Public Class NoteWindowViewModel
     ''' lies before the pointer. If the parent is neither Inline nor Block, both stay 0.
     ''' </summary>
     Private Sub ApplyTextEffect(ByVal range As TextRange, ByVal brush As SolidColorBrush)
-        Dim tp As TextPointer = range.Start
-
         Dim textEffect As New TextEffect()
         textEffect.Foreground = brush
 
