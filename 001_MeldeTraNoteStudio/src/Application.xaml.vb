@@ -45,12 +45,9 @@ Class Application
                 ' padding with an empty string, and sends "/show" when it has none.
                 InterCom.InterComClient(e.Args(0), e.Args(1))
             ElseIf e.Args.Count > 0 Then
-                Dim emptyArg As String = ""
-                InterCom.InterComClient(e.Args(0), emptyArg)
+                InterCom.InterComClient(e.Args(0), "")
             Else
-                Dim args1 As String = "/show"
-                Dim args2 As String = ""
-                InterCom.InterComClient(args1, args2)
+                InterCom.InterComClient("/show", "")
             End If
 
             ' Kill application

@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Runtime.Remoting.Messaging
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -82,10 +81,10 @@ Partial Public Class MainWindow : Inherits MahApps.Metro.Controls.MetroWindow
 
             If DataContext IsNot Nothing Then CType(DataContext, MainWindowViewModel).OpenNote.Execute(Nothing)
         Else
-            Dim mMainWindowViewModel = CType(DataContext, MainWindowViewModel)
+            Dim mainViewModel = CType(DataContext, MainWindowViewModel)
 
-            mMainWindowViewModel.SelectedNote = New NoteViewModel() With {.Title = iNoteTitle}
-            mMainWindowViewModel.OpenNote.Execute(Nothing)
+            mainViewModel.SelectedNote = New NoteViewModel() With {.Title = iNoteTitle}
+            mainViewModel.OpenNote.Execute(Nothing)
         End If
 
 

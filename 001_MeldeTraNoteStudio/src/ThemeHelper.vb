@@ -70,12 +70,12 @@ Public Class ThemeHelper
         Dim di As New IO.DirectoryInfo(themesPath)
         ' The themes folder must exist, since GetFiles sits outside the Try and a missing folder
         ' throws out of this method and the constructor.
-        For Each themeTemp As IO.FileInfo In di.GetFiles("*.xml")
+        For Each themeFile As IO.FileInfo In di.GetFiles("*.xml")
             Try
-                Dim xdoc As XDocument = XDocument.Load(themeTemp.FullName)
+                Dim xdoc As XDocument = XDocument.Load(themeFile.FullName)
                 ' Replace is case-sensitive, so "Blue.xml" gives "Blue" but "Blue.XML" keeps its
                 ' extension.
-                Dim themeName As String = themeTemp.Name.Replace(".xml", "")
+                Dim themeName As String = themeFile.Name.Replace(".xml", "")
                 ' Single requires the root element to be Theme; otherwise it throws, and the catch
                 ' below skips just that file, as does a missing AccentColor element.
                 Dim themeXElementFromFile = (From themeElement In xdoc.Elements("Theme")).Single
